@@ -25,7 +25,7 @@ static struct {
     char format[128];
     double length_ms, position_ms, started;
     int rate, speed, mode;
-    int left_volume, right_volume, left_off, right_off, all_off;
+    int left_volume, right_volume;
 } dev;
 
 static double now_ms(void)
@@ -83,14 +83,10 @@ static int open_file(const char *path, const char *alias)
     return 0;
 }
 
-/* Reads "on" or "off" into *flag as off = 1. */
-static int on_off(const char *word, int *flag)
+/* A channel's on or off is taken and, as nothing sounds, has no further effect. */
+static int on_off(const char *word)
 {
-    if (!strcmp(word, "on") || !strcmp(word, "off")) {
-        *flag = !strcmp(word, "off");
-        return 0;
-    }
-    return MCIERR_UNRECOGNIZED_COMMAND;
+    return !strcmp(word, "on") || !strcmp(word, "off") ? 0 : MCIERR_UNRECOGNIZED_COMMAND;
 }
 
 static int clamp_volume(const char *word)
@@ -139,7 +135,7 @@ static int device_command(const char *verb, char **w, int n, char *reply, size_t
     else if (!strcmp(verb, "set") && n == 2 && !strcmp(w[0], "speed") && atoi(w[1]) > 0)
         dev.speed = atoi(w[1]);
     else if (!strcmp(verb, "set") && n == 3 && !strcmp(w[0], "audio") && !strcmp(w[1], "all"))
-        return on_off(w[2], &dev.all_off);
+        return on_off(w[2]);
     else if (!strcmp(verb, "setaudio") && n == 3 && !strcmp(w[0], "volume") && !strcmp(w[1], "to"))
         dev.left_volume = dev.right_volume = clamp_volume(w[2]);
     else if (!strcmp(verb, "setaudio") && n == 4 && !strcmp(w[0], "left") && !strcmp(w[1], "volume")
@@ -148,10 +144,8 @@ static int device_command(const char *verb, char **w, int n, char *reply, size_t
     else if (!strcmp(verb, "setaudio") && n == 4 && !strcmp(w[0], "right") && !strcmp(w[1], "volume")
              && !strcmp(w[2], "to"))
         dev.right_volume = clamp_volume(w[3]);
-    else if (!strcmp(verb, "setaudio") && n == 2 && !strcmp(w[0], "left"))
-        return on_off(w[1], &dev.left_off);
-    else if (!strcmp(verb, "setaudio") && n == 2 && !strcmp(w[0], "right"))
-        return on_off(w[1], &dev.right_off);
+    else if (!strcmp(verb, "setaudio") && n == 2 && (!strcmp(w[0], "left") || !strcmp(w[0], "right")))
+        return on_off(w[1]);
     else
         return MCIERR_UNRECOGNIZED_COMMAND;
     return 0;
