@@ -400,10 +400,10 @@ Public Class csMusicLibrary
         Dim n As Integer = 0
 
         Try
-            rightLeft = ""
+            rightLeft = source
             n = Len(source)
             ' Scans from the right, so only the last token counts: a.b.mp3 gives a.b. A name with
-            ' no token gives "", so fileNoPathOrExt returns "" for a file without an extension.
+            ' no token is returned whole, so fileNoPathOrExt keeps a file without an extension.
             Do While (n >= 1)
                 If Mid(source, n, 1) = token Then
                     rightLeft = Left(source, n - 1)
@@ -702,8 +702,8 @@ Public Class csMusicLibrary
             Dim rtnS As String = filename, temp As String
             Dim tempI As Integer = 0
 
-            'see if the MP3 file ends with .mp3
-            If rtnS.EndsWith("mp3" & """") = True Then
+            'see if the MP3 file ends with .mp3 and is open with a length
+            If rtnS.EndsWith("mp3" & """") = True AndAlso durationInSec > 0 Then
                 ' remove the quotes from the string
 
                 'The string will contain quotes around spaces, these
@@ -1058,7 +1058,8 @@ Public Class csMusicLibrary
             Dim rtnS As String = Space(7), returnS As String
 
             returnS = "status song mode"
-            mciSendString(returnS, rtnS, 128, 0)
+            ' MCI counts the closing NUL in the size, so the 7 characters take 8.
+            mciSendString(returnS, rtnS, Len(rtnS) + 1, 0)
 
             ' Exact comparison, so "paused", "stopped" or any other mode gives False.
             If rtnS = "playing" Then

@@ -181,6 +181,7 @@ Public Class playbackTests
     <Fact>
     Public Sub mp3BitrateOnlyForMp3Files()
         music.filename = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "tone-16kbps.mp3")
+        Assert.Equal(0, music.mp3BitrateBits)
         music.playMusic()
         Assert.InRange(music.mp3BitrateKB, 15, 18)
         play(5)
