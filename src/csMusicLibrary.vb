@@ -210,18 +210,18 @@ Public Class csMusicLibrary
             rightChannelMute = _rChanValue
         End Get
         Set(ByVal Value As Boolean)
-            Dim sReturn, sReturnS As String
+            Dim rtnS, returnS As String
 
             ' True sends "off", meaning the channel is muted.
             If Value = True Then
-                sReturnS = "setaudio song right off"
-                sReturn = 0
-                mciSendString(sReturnS, sReturn, 0, 0)
+                returnS = "setaudio song right off"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _rChanValue = Value
             Else
-                sReturn = "setaudio song right on"
-                sReturnS = 0
-                mciSendString(sReturn, sReturnS, 0, 0)
+                returnS = "setaudio song right on"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _rChanValue = Value
             End If
         End Set
@@ -235,17 +235,17 @@ Public Class csMusicLibrary
             leftChannelMute = _lChanValue
         End Get
         Set(ByVal value As Boolean)
-            Dim sReturn, sReturnS As String
+            Dim rtnS, returnS As String
 
             If value = True Then
-                sReturnS = "setaudio song left off"
-                sReturn = 0
-                mciSendString(sReturnS, sReturn, 0, 0)
+                returnS = "setaudio song left off"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _lChanValue = value
             Else
-                sReturn = "setaudio song left on"
-                sReturnS = 0
-                mciSendString(sReturn, sReturnS, 0, 0)
+                returnS = "setaudio song left on"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _lChanValue = value
             End If
         End Set
@@ -667,19 +667,19 @@ Public Class csMusicLibrary
             muteSoundOutput = _muteOutput
         End Get
         Set(ByVal value As Boolean)
-            Dim sReturn, sReturnS As String
+            Dim rtnS, returnS As String
 
             ' Mutes both channels with one command. The left and right mute flags are not updated
             ' by this.
             If value = True Then
-                sReturnS = "set song audio all off"
-                sReturn = 0
-                mciSendString(sReturnS, sReturn, 0, 0)
+                returnS = "set song audio all off"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _muteOutput = value
             Else
-                sReturn = "set song audio all on"
-                sReturnS = 0
-                mciSendString(sReturn, sReturnS, 0, 0)
+                returnS = "set song audio all on"
+                rtnS = 0
+                mciSendString(returnS, rtnS, 0, 0)
                 _muteOutput = value
             End If
         End Set
