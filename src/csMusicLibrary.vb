@@ -628,9 +628,9 @@ Public Class csMusicLibrary
         ' PURPOSE: To format the position of a song
         ' RETURNS: The position of the current song formated
         Get
-            Dim t As Integer, sec As Integer
+            Dim t As Integer, minutes As Integer
             t = 0
-            sec = 0
+            minutes = 0
 
             t = Val(positionInSec)
 
@@ -641,17 +641,17 @@ Public Class csMusicLibrary
             End If
 
             If (t > 59) Then
-                sec = Int(t / 60)
-                t = t - (sec * 60)
+                minutes = Int(t / 60)
+                t = t - (minutes * 60)
 
-                _fPos = Format(sec, "0") & ":" & Format(t, "00")
+                _fPos = Format(minutes, "0") & ":" & Format(t, "00")
             End If
 
             formatPosition = _fPos
 
             'some cleanup
             t = Nothing
-            sec = Nothing
+            minutes = Nothing
             _fPos = Nothing
 
         End Get
