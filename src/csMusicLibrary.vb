@@ -615,7 +615,7 @@ Public Class csMusicLibrary
         '          current song
         Get
             ' This rounds, not truncates: 12,600 ms gives 13 and 12,500 ms gives 12.
-            _posSec = Val(positionInMS() / 1000)
+            _posSec = positionInMS() / 1000
 
             positionInSec = _posSec
 
@@ -632,7 +632,7 @@ Public Class csMusicLibrary
             t = 0
             minutes = 0
 
-            t = Val(positionInSec)
+            t = positionInSec
 
             ' Minutes and seconds only, with no hours field: 45 s gives 0:45, 75 s gives 1:15 and
             ' 3725 s gives 62:05.
