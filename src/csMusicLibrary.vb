@@ -699,7 +699,7 @@ Public Class csMusicLibrary
         '           value of the property dividedy 1000
         '
         Get
-            Dim rtnS As String = filename, temp As String
+            Dim rtnS As String = filename
             Dim tempI As Integer = 0
 
             'see if the MP3 file ends with .mp3 and is open with a length
@@ -731,7 +731,6 @@ Public Class csMusicLibrary
             mp3BitrateBits = _bitrateBits
 
             tempI = Nothing
-            temp = Nothing
             rtnS = Nothing
             _bitrateBits = Nothing
 
