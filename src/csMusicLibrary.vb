@@ -353,7 +353,7 @@ Public Class csMusicLibrary
         Get
             Dim t As Integer = timeRemainingInMS
 
-            _fTRemaining = getThisTime(t)
+            _fTRemaining = formatTime(t)
 
             formatTimeRemaining = _fTRemaining
 
@@ -911,7 +911,7 @@ Public Class csMusicLibrary
             Dim n As Integer = 0
 
             ' "ms" is the short form of milliseconds, so the length read next is in ms, as
-            ' getThisTime expects.
+            ' formatTime expects.
             returnS = "set song time format ms"
             mciSendString(returnS, rtnS, 128, 0)
 
@@ -919,7 +919,7 @@ Public Class csMusicLibrary
             mciSendString(returnS, rtnS, 128, 0)
 
             n = Val(rtnS)
-            _fDur = getThisTime(n)
+            _fDur = formatTime(n)
 
             formatDuration = _fDur
 
@@ -931,7 +931,7 @@ Public Class csMusicLibrary
         End Get
     End Property
 
-    Private Function getThisTime(ByVal timein As Integer) As String
+    Private Function formatTime(ByVal timein As Integer) As String
         ' PURPOSE: To get the time in hh:mm:ss format 
         '
         Dim hh, mm, ss As Integer
@@ -981,7 +981,7 @@ Public Class csMusicLibrary
                 retVal = retVal & "00"
             End If
 
-            getThisTime = retVal
+            formatTime = retVal
 
             'Clean up
             hh = Nothing
