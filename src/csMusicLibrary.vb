@@ -489,7 +489,7 @@ Public Class csMusicLibrary
         '         in the srcList collection
         '
         Dim c As Integer = 0
-        Dim mrk As String = Nothing
+        Dim songPath As String = Nothing
 
         ' StreamWriter(path) overwrites an existing file. It is created outside the Try, so a bad
         ' path throws to the caller.
@@ -500,8 +500,8 @@ Public Class csMusicLibrary
                 For c = 0 To (.Count - 1)
                     ' Collection indexes start at 1, hence c + 1. Items are written one per line,
                     ' which openPlaylist reads back in the same order.
-                    mrk = .Item(c + 1)
-                    fs.WriteLine(mrk)
+                    songPath = .Item(c + 1)
+                    fs.WriteLine(songPath)
                 Next
             End With
             fs.Flush()
@@ -509,7 +509,7 @@ Public Class csMusicLibrary
             fs.Close()
             fs = Nothing
             c = Nothing
-            mrk = Nothing
+            songPath = Nothing
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, " Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
