@@ -361,8 +361,8 @@ Public Class csMusicLibrary
         End Get
     End Property
 
-    Private Function getLastBackSlash(ByVal path As String) As String
-        ' PURPOSE: To find the last backslash in the given path
+    Private Function afterLastBackSlash(ByVal path As String) As String
+        ' PURPOSE: To return what follows the last backslash in the given path
         Dim i As Integer = 0
         Dim savei As Integer = 0 'variable to save i
         Dim slashPos As Integer = 0 'var to save slash position
@@ -378,7 +378,7 @@ Public Class csMusicLibrary
             Next i
 
             'get the return value
-            getLastBackSlash = Right(path, Len(path) - savei)
+            afterLastBackSlash = Right(path, Len(path) - savei)
 
             'cleanup
             i = Nothing
@@ -430,8 +430,8 @@ Public Class csMusicLibrary
         fileNoPathOrExt = Nothing
 
         Try
-            'Get the last backslash in the path
-            tmp = getLastBackSlash(srcItem)
+            'Get what follows the last backslash in the path
+            tmp = afterLastBackSlash(srcItem)
 
             'Go from the right to the first "." and return string
             'to the left. Value is in tmp2
