@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Jobs 16 to 18, which need no MCI.</summary>
+''' <summary>Playlists and file names, which need no MCI.</summary>
 Public Class fileTests
 
     Private ReadOnly music As New csMusicLibrary

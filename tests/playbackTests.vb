@@ -5,8 +5,8 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Jobs 1 to 15. Every instance drives the one MCI alias "song", here through the stand-in for
-''' winmm.dll in stubs/, so these tests never run in parallel.
+''' Playback and what MCI reports. Every instance drives the one MCI alias "song", here through
+''' the stand-in for winmm.dll in stubs/, so these tests never run in parallel.
 ''' </summary>
 Public Class playbackTests
     Implements IDisposable
